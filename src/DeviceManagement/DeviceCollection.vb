@@ -79,6 +79,7 @@ Public Class DeviceCollection
     ''' </summary>
     Private Sub New(dcl As DeviceClassCollection, statusDlg As DeviceScanningHandler)
         Dim progress As Integer
+        dc_classCollection = dcl
         For Each dc As DeviceClass In dcl.Values
             If dc.IsValidClass Then
                 If statusDlg IsNot Nothing Then statusDlg.Invoke(Me, dc, progress, dcl.Count)
