@@ -96,6 +96,11 @@ Public Class BackupTests
     End Sub
 
     <Fact>
+    Public Sub BackupPathsDropWhatFileNamesMayNotHold()
+        Assert.Equal("Sample Adapter1", Utils.PathStringFilter("Sample: Adapter/1*"))
+    End Sub
+
+    <Fact>
     Public Sub RepeatedBackupRefusesToOverwriteUnlessAllowed()
         Dim folder As String = NewFolder()
         Dim devs As DeviceCollection = Ticked(Scan(), AudioName)
@@ -169,7 +174,7 @@ Public Class BackupTests
         Utils.InitUtils(folder)
         offline.Dispose()
         Assert.Equal(LiveRegKey, DeviceClassCollection.RegKey)
-        Assert.Equal(3, DeviceCollection.Create(Nothing).Count)
+        Assert.Equal(DevicePortability.DCmp_Full, Find(DeviceCollection.Create(Nothing), NetName).PortabilityLevel)
         Directory.Delete(folder, True)
     End Sub
 End Class

@@ -73,6 +73,7 @@ Public Class Device
         End Get
     End Property
 
+    ''' <summary>Gets how far the driver can be backed up: its INF and every file it copies found.</summary>
     Public ReadOnly Property PortabilityLevel() As DevicePortability
         Get
             Return dv_Portability
