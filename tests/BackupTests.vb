@@ -135,6 +135,13 @@ Public Class BackupTests
         bk.Backup()
         Assert.Equal({BackupRestoreErrorCodes.BRE_LackOfSpace}, codes.ToArray())
         Assert.Empty(Directory.GetFileSystemEntries(folder))
+
+        ' An unforeseen failure, here a missing device list, is reported too.
+        Dim missing As New DeviceBackup(Nothing, folder, Nothing)
+        missing.FileManager = bk.FileManager
+        AddHandler missing.BackupError, Sub(sender, e) codes.Add(e.Code)
+        missing.Backup()
+        Assert.Equal({BackupRestoreErrorCodes.BRE_LackOfSpace, BackupRestoreErrorCodes.BRE_Generic}, codes.ToArray())
         Directory.Delete(folder, True)
     End Sub
 

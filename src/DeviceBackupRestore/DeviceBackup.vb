@@ -179,12 +179,12 @@ Namespace DeviceBackupRestore
             ' This assigns the field directly, so environment variables in the constructor
             ' argument are not expanded, unlike when BackupPath is set.
             bk_Path = path
-            BackupInfoFile = My.Settings.StdBackupInfoFile
             If String.IsNullOrEmpty(dateFmt) Then
                 BackupDateFormat = My.Settings.DateTimePattern
             Else
                 BackupDateFormat = dateFmt
             End If
+            BackupInfoFile = My.Settings.StdBackupInfoFile
         End Sub
 
         ''' <summary>
@@ -316,7 +316,7 @@ Namespace DeviceBackupRestore
                             currDev.ExtendedInfo("Backuped") = False
                             currDev.ExtendedInfo("BackupPath") = String.Empty
 
-                            If Not String.IsNullOrEmpty(curBkDir) Then
+                            If Not String.IsNullOrEmpty(devDir) Then
                                 'create the backup directory if doesn't exists
                                 If Not Me.FileManager.DirectoryExists(curBkDir) Then
                                     Me.FileManager.CreateDirectory(curBkDir)
@@ -391,7 +391,8 @@ Namespace DeviceBackupRestore
                     Exit Sub
                 End If
             Catch ex As Exception
-                'Catch any unforeseen error 
+                'Catch any unforeseen error and report it
+                RaiseEvent BackupError(Me, New ExceptionEventArgs(BackupRestoreErrorCodes.BRE_Generic))
                 Exit Sub
             Finally
                 ' This is always raised, including on lack of space, cancellation, a missing file
@@ -426,10 +427,13 @@ Namespace DeviceBackupRestore
                         ' root.
                         fStream.Flush()
                     End Using
-                    'Copy the temp file using fileManager (to ensure validity of path)
-                    Me.FileManager.Copy(tmpFileName, Path.Combine(Me.BackupPath, Me.BackupInfoFile), True)
-                    'delete temp file
-                    File.Delete(tmpFileName)
+                    Try
+                        'Copy the temp file using fileManager (to ensure validity of path)
+                        Me.FileManager.Copy(tmpFileName, Path.Combine(Me.BackupPath, Me.BackupInfoFile), True)
+                    Finally
+                        'delete temp file
+                        File.Delete(tmpFileName)
+                    End Try
                 End Using
                 'No errors occurred during Serialization process
                 Return True

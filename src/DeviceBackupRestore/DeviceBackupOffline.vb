@@ -124,7 +124,9 @@ Namespace DeviceBackupRestore
         Private Sub New(ByVal sysDir As String)
             ' If the hive fails to load, construction still completes. The name stays Nothing,
             ' registry paths are unchanged, and the cause is reported through HasPathError or
-            ' HasPrivilegeError. Any later failure throws, and Create turns that into Nothing.
+            ' HasPrivilegeError. Any later failure unloads the hive and throws, and Create turns
+            ' that into Nothing.
+            Dim key As RegistryKey = Nothing
             Try
                 ' Load registry file
                 If Not LoadRegistryFile(sysDir) Then
@@ -132,7 +134,7 @@ Namespace DeviceBackupRestore
                 End If
 
                 ' Fetch computer offline name
-                Dim key As RegistryKey = Registry.LocalMachine.OpenSubKey(My.Settings.OfflineKeyName, False)
+                key = Registry.LocalMachine.OpenSubKey(My.Settings.OfflineKeyName, False)
                 Dim controlSet As String = ""
                 Dim nameKey As RegistryKey = Nothing
                 ' The first subkey starting with "ControlSet", in enumeration order, supplies both
@@ -171,6 +173,8 @@ Namespace DeviceBackupRestore
                 key.Close()
             Catch ex As Exception
                 ' The original exception is dropped. Callers only see Nothing from Create.
+                If key IsNot Nothing Then key.Close()
+                UnloadRegistryFile()
                 Throw New Exception
             End Try
 
@@ -288,7 +292,7 @@ Namespace DeviceBackupRestore
                 ' can run before every load.
                 lRetVal = RegUnloadKey(New IntPtr(&H80000002), My.Settings.OfflineKeyName & vbNullChar)
 
-                Return Not lRetVal = IntPtr.Zero
+                Return lRetVal = IntPtr.Zero
             Catch ex As Exception
                 Return False
             End Try

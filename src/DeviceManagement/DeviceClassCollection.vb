@@ -42,8 +42,10 @@ Public Class DeviceClassCollection
                 Dim c As DeviceClass = DeviceClass.Create(g)
                 If c.IsValidClass = True Then
                     ' The first class with a given name wins; later ones with the same name are
-                    ' dropped.
-                    If Not retVal.ContainsKey(c.ClassName) Then retVal.Add(c.ClassName, c)
+                    ' disposed.
+                    If Not retVal.ContainsKey(c.ClassName) Then retVal.Add(c.ClassName, c) Else c.Dispose()
+                Else
+                    c.Dispose()
                 End If
 
             Next
