@@ -138,7 +138,7 @@ Public Class BackupTests
 
         ' An unforeseen failure, here a missing device list, is reported too.
         Dim missing As New DeviceBackup(Nothing, folder, Nothing)
-        missing.FileManager = bk.FileManager
+        missing.FileManager = New BRStdFileManager(folder)
         AddHandler missing.BackupError, Sub(sender, e) codes.Add(e.Code)
         missing.Backup()
         Assert.Equal({BackupRestoreErrorCodes.BRE_LackOfSpace, BackupRestoreErrorCodes.BRE_Generic}, codes.ToArray())
