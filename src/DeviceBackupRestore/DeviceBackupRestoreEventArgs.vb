@@ -61,7 +61,7 @@ Namespace DeviceBackupRestore
             m_errors = errs
             ' Size defaults to 0 when the caller omits it, so 0 can mean "not given" as well as an
             ' empty file.
-            m_Size = size
+            m_size = size
         End Sub
     End Class
 

@@ -8,7 +8,7 @@ Public Class DeviceFilter
     ''' <summary>
     ''' -1 means "any portability"; Match skips the portability test for this value.
     ''' </summary>
-    Private flt_Compatibility As DevicePortability = CInt(-1)
+    Private flt_Compatibility As DevicePortability = -1
     Private flt_DeviceClass As DeviceClass = Nothing
 
     Public Enum DeviceFilterProviders
@@ -19,7 +19,7 @@ Public Class DeviceFilter
 
 
     Public Sub New()
-        flt_Compatibility = CInt(-1)
+        flt_Compatibility = -1
         flt_DeviceClass = Nothing
 
         flt_MustSigned = False
@@ -87,7 +87,7 @@ Public Class DeviceFilter
         End If
 
         If Me.flt_MustSigned = True AndAlso dv.IsDigitalSigned = False Then Return False
-        If Me.flt_Compatibility <> CInt(-1) AndAlso dv.PortabilityLevel <> Me.flt_Compatibility Then Return False
+        If Me.flt_Compatibility <> -1 AndAlso dv.PortabilityLevel <> Me.flt_Compatibility Then Return False
 
         Return True
     End Function
