@@ -260,11 +260,11 @@ Namespace DeviceBackupRestore
 
                 ' Load reg file
                 Dim lRetVal As IntPtr
-                ' &H80000002 is the predefined HKEY_LOCAL_MACHINE handle, so the hive appears
-                ' under HKLM\OfflineKeyName. That is why the constructor reads it through
+                ' RegistryHive.LocalMachine is the predefined HKEY_LOCAL_MACHINE handle, so the
+                ' hive appears under HKLM\OfflineKeyName. That is why the constructor reads it through
                 ' Registry.LocalMachine. The unload just before clears a hive left under that
                 ' name, because loading fails when the name is already in use.
-                lRetVal = RegLoadKey(New IntPtr(&H80000002), My.Settings.OfflineKeyName, regFile)
+                lRetVal = RegLoadKey(New IntPtr(RegistryHive.LocalMachine), My.Settings.OfflineKeyName, regFile)
 
                 ' Check error
                 If lRetVal <> IntPtr.Zero Then
@@ -290,7 +290,7 @@ Namespace DeviceBackupRestore
                 Dim lRetVal As IntPtr
                 ' Any failure, such as nothing being loaded under that name, is absorbed, so this
                 ' can run before every load.
-                lRetVal = RegUnloadKey(New IntPtr(&H80000002), My.Settings.OfflineKeyName & vbNullChar)
+                lRetVal = RegUnloadKey(New IntPtr(RegistryHive.LocalMachine), My.Settings.OfflineKeyName & vbNullChar)
 
                 Return lRetVal = IntPtr.Zero
             Catch ex As Exception
