@@ -261,9 +261,9 @@ Namespace DeviceBackupRestore
                 ' Load reg file
                 Dim lRetVal As IntPtr
                 ' RegistryHive.LocalMachine is the predefined HKEY_LOCAL_MACHINE handle, so the
-                ' hive appears under HKLM\OfflineKeyName. That is why the constructor reads it through
-                ' Registry.LocalMachine. The unload just before clears a hive left under that
-                ' name, because loading fails when the name is already in use.
+                ' hive appears under HKLM\OfflineKeyName. That is why the constructor reads it
+                ' through Registry.LocalMachine. The unload just before clears a hive left under
+                ' that name, because loading fails when the name is already in use.
                 lRetVal = RegLoadKey(New IntPtr(RegistryHive.LocalMachine), My.Settings.OfflineKeyName, regFile)
 
                 ' Check error
